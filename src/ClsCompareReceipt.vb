@@ -972,7 +972,7 @@ Public Class ClsCompareReceipt
                                     drReceipt("ProductName") = "ProductName"
                                     drReceipt("UnitPrice") = "UnitPrice"
                                     drReceipt("Qty") = "Qty"
-                                    drReceipt("SubTotal") = "SubTatal"
+                                    drReceipt("SubTotal") = "SubTotal"
                                     drReceipt("Discount") = "Discount"
                                     drReceipt("Total") = "Total"
                                 End If
@@ -1268,7 +1268,7 @@ Public Class ClsCompareReceipt
                                     drReceipt("ProductName") = "ProductName"
                                     drReceipt("UnitPrice") = "UnitPrice"
                                     drReceipt("Qty") = "Qty"
-                                    drReceipt("SubTotal") = "SubTatal"
+                                    drReceipt("SubTotal") = "SubTotal"
                                     drReceipt("Discount") = "Discount"
                                     drReceipt("Total") = "Total"
                                 End If
