@@ -8,8 +8,8 @@ Imports System.Web.UI.Page
 Public Class ClsFunction
 
     Public Enum _TypeList
-        Index = 0
-        Value = 1
+        Index = 1
+        Value = 2
     End Enum
 
     Public Sub AddDataTableIntoCbo(ByVal Dt As DataTable, ByRef Cbo As System.Web.UI.WebControls.DropDownList, ByVal TxtField As String, ByVal IDField As String, ByVal List As String, Optional ByVal AddAll As Boolean = False, Optional ByVal TypeList As _TypeList = _TypeList.Index)

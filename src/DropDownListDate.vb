@@ -42,7 +42,7 @@ Public Class DropDownListDate
 	Public Function Month(ByVal langId As Integer) As List(Of DropDownListDate_Data)
 		Dim monthEng As String() = {"January", "February", "March", "April", "May", "June", "July", "August", "September", "October", "November", "December"}
 		Dim monthValEng As Integer() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12}
-		Dim monthThai As String() = {"มกราคม", "กุมภาาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฏาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"}
+		Dim monthThai As String() = {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"}
 		Dim monthValThai As Integer() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12}
 		Dim lstData As List(Of DropDownListDate_Data) = New List(Of DropDownListDate_Data)()
 		Dim objData As DropDownListDate_Data
