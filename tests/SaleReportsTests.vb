@@ -29,8 +29,18 @@ Public Class SummarySaleReportRealTimeTests
         (2, Today, 100), (2, Today.AddDays(-1), 200), (2, Today.AddDays(-5), 50),
         (2, Today.AddMonths(-1), 1000), (2, Today.AddMonths(-2), 500), (3, Today.AddDays(-2), 300)}
 
-    ''' <summary>Shops Siam (2) and Chiang Mai (3), the sales above, and a target of 1,000 for Siam this month.</summary>
-    Private Shared Function Run() As SummarySaleRealTime_Data
+    ''' <summary>A shop's sales before today in the month of the given day.</summary>
+    Private Shared Function MonthSales(ByVal shop As Integer, ByVal month As Date) As Double
+        Return Sales.Where(Function(s) s.Shop = shop AndAlso s.Day < Today AndAlso s.Day.Month = month.Month AndAlso s.Day.Year = month.Year).Sum(Function(s) s.Amount)
+    End Function
+
+    ''' <summary>
+    ''' Shops Siam (2) and Chiang Mai (3), the sales above, and a target of 1,000 for Siam on the
+    ''' first of this month (the one on the second does not count).
+    ''' </summary>
+    <Fact>
+    Public Sub GivesDaysMonthsEstimateAndTargetPerShopWithCaptionsAndSumTotal()
+        Dim report As SummarySaleRealTime_Data
         Using db As New Db
             db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 2, "S01", "Siam")
             db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 3, "S02", "Chiang Mai")
@@ -39,18 +49,9 @@ Public Class SummarySaleReportRealTimeTests
             Next
             db.Add("producttargetshop", "ProductLevelID,TargetDate,Target", 2, New Date(Today.Year, Today.Month, 1), 1000)
             db.Add("producttargetshop", "ProductLevelID,TargetDate,Target", 2, New Date(Today.Year, Today.Month, 2), 9000)
-            Return ClsSaleReports.SummarySaleReportRealTime(db.Util, db.Cnn).Single()
+            report = ClsSaleReports.SummarySaleReportRealTime(db.Util, db.Cnn).Single()
         End Using
-    End Function
 
-    ''' <summary>A shop's sales before today in the month of the given day.</summary>
-    Private Shared Function MonthSales(ByVal shop As Integer, ByVal month As Date) As Double
-        Return Sales.Where(Function(s) s.Shop = shop AndAlso s.Day < Today AndAlso s.Day.Month = month.Month AndAlso s.Day.Year = month.Year).Sum(Function(s) s.Amount)
-    End Function
-
-    <Fact>
-    Public Sub GivesEachShopsDaysAndMonthsWithCaptions()
-        Dim report As SummarySaleRealTime_Data = Run()
         Dim captions As SummarySaleReportRealTime_Columns = report.SummarySaleColumn.Single()
         Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
         Assert.Equal(Today.AddDays(-5).ToString("dd/MM/yy", inv) & "|" & Today.ToString("dd/MM/yy", inv) & "|" & Today.AddMonths(-2).ToString("MMMM", inv),
@@ -58,18 +59,13 @@ Public Class SummarySaleReportRealTimeTests
 
         Dim rows As List(Of SummarySaleReportRealTime_Data) = report.SummarySaleData
         Dim siam As SummarySaleReportRealTime_Data = rows(0)
+        Dim current As Double = MonthSales(2, Today)
         Assert.Equal("S01 : Siam", siam.ProductLevelName)
         Assert.Equal({100.0, 200, 0, 0, 0, 50}, {siam.CurrentDay, siam.OneDay, siam.TwoDay, siam.ThreeDay, siam.FourDay, siam.FiveDay})
-        Assert.Equal({MonthSales(2, Today), MonthSales(2, Today.AddMonths(-1)), MonthSales(2, Today.AddMonths(-2))}, {siam.CurrentMonth, siam.OneMonth, siam.TwoMonth})
+        Assert.Equal({current, MonthSales(2, Today.AddMonths(-1)), MonthSales(2, Today.AddMonths(-2))}, {siam.CurrentMonth, siam.OneMonth, siam.TwoMonth})
         Assert.Equal(300, rows(1).TwoDay)
-    End Sub
 
-    <Fact>
-    Public Sub EstimatesTheMonthAndSetsItAgainstTheTarget()
-        Dim rows As List(Of SummarySaleReportRealTime_Data) = Run().SummarySaleData
-        Dim siam As SummarySaleReportRealTime_Data = rows(0)
-        Dim current As Double = MonthSales(2, Today)
-        Dim days As Integer = Sales.Where(Function(s) s.Shop = 2 AndAlso s.Day < Today AndAlso s.Day.Month = Today.Month).Count()
+        Dim days As Integer = Sales.Count(Function(s) s.Shop = 2 AndAlso s.Day < Today AndAlso s.Day.Month = Today.Month AndAlso s.Day.Year = Today.Year)
         Assert.Equal(If(days = 0, 0, Math.Round(current * Date.DaysInMonth(Today.Year, Today.Month) / days, 2)), siam.AveragePerMonth)
         Assert.Equal({1000, current - 1000, current / 1000 * 100}, {siam.TargetSale, siam.DiffTargetSale, siam.PercentPerMonth})
         Assert.Equal({0.0, 0, 0}, {rows(1).TargetSale, rows(1).DiffTargetSale, rows(1).PercentPerMonth})
