@@ -777,7 +777,7 @@ Public Class ClsCompareReceipt
                             ' The per-line Discount column is TotalPrice minus SalePrice. For
                             ' example, 100.00 − 90.00 shows 10.00.
                             drReceipt("Discount") = Format(RowReceipt(j)("TotalPrice") - RowReceipt(j)("SalePrice"), "#,##0.00")
-                            TotalDiscount = TotalDiscount + (RowReceipt(j)("SalePrice") - RowReceipt(j)("TotalPrice"))
+                            TotalDiscount = TotalDiscount + (RowReceipt(j)("TotalPrice") - RowReceipt(j)("SalePrice"))
                             drReceipt("Total") = Format(RowReceipt(j)("SalePrice"), "#,##0.00")
                             TotalSalePrice = TotalSalePrice + RowReceipt(j)("SalePrice")
                             dtResult.Rows.Add(drReceipt)
@@ -1058,7 +1058,7 @@ Public Class ClsCompareReceipt
                             drReceipt("SubTotal") = Format(RowReceipt(j)("TotalPrice"), "#,##0.00")
                             PriceProductAmount = PriceProductAmount + RowReceipt(j)("TotalPrice")
                             drReceipt("Discount") = Format(RowReceipt(j)("TotalPrice") - RowReceipt(j)("SalePrice"), "#,##0.00")
-                            TotalDiscount = TotalDiscount + (RowReceipt(j)("SalePrice") - RowReceipt(j)("TotalPrice"))
+                            TotalDiscount = TotalDiscount + (RowReceipt(j)("TotalPrice") - RowReceipt(j)("SalePrice"))
                             drReceipt("Total") = Format(RowReceipt(j)("SalePrice"), "#,##0.00")
                             TotalSalePrice = TotalSalePrice + RowReceipt(j)("SalePrice")
                             dtResult.Rows.Add(drReceipt)
@@ -1106,7 +1106,7 @@ Public Class ClsCompareReceipt
                         Next
                     End If
 
-                    If DtHead.Rows(i)("ServiceChargeVat") > 0 Then
+                    If DtHead.Rows(i)("ServiceChargeVat") + DtHead.Rows(i)("TransactionExcludeVAT") > 0 Then
 
                         For ti As Integer = 1 To 1
                             drReceipt = dtResult.NewRow

@@ -72,7 +72,7 @@ Public Class ClsFunction
             Return ""
         Else
             If IsNumeric(dt.Rows(Row)(Field)) Then
-                Return Format(dt.Rows(Row)(Field), "#,##0.00")
+                Return Format(CDec(dt.Rows(Row)(Field)), "#,##0.00")
             Else
                 Return dt.Rows(Row)(Field)
             End If

@@ -6,7 +6,8 @@ Public Class CompareReceiptTests
     ''' <summary>
     ''' Two shops (Siam in display mode 1, Chiang Mai in mode 2). Transaction 100/1 at Siam has two
     ''' bill prints (4 for 360.00, then 4 for 400.00) and a receipt R0001 of 350.00 with a promotion and two pay
-    ''' types; transaction 101/1 has one bill and a receipt of the same 200.00. Order 100/1 holds a
+    ''' types; transaction 101/1 has one bill and a receipt of the same 200.00 with 7.00 of
+    ''' TransactionExcludeVAT and no service charge. Order 100/1 holds a
     ''' line of Anan (Rice) and one of Chai (Tea).
     ''' </summary>
     Private Shared Sub Lay(ByVal db As Db)
@@ -34,7 +35,7 @@ Public Class CompareReceiptTests
         db.Add("recordordertransaction", rec, 2, 100, 1, 3, 2, Day1, 1, "", 4, 400, Day1.AddHours(13), 2, 0, 0, 0, 10)
         db.Add("recordordertransaction", rec, 3, 100, 1, 4, 2, Day1, 1, "R0001", 3, 350, Day1.AddHours(14), 2, 10, 0.7, 7, 11)
         db.Add("recordordertransaction", rec, 4, 101, 1, 3, 2, Day1, 1, "", 2, 200, Day1.AddHours(15), 1, 0, 0, 0, 10)
-        db.Add("recordordertransaction", rec, 5, 101, 1, 4, 2, Day1, 1, "R0002", 2, 200, Day1.AddHours(16), 1, 0, 0, 0, 10)
+        db.Add("recordordertransaction", rec, 5, 101, 1, 4, 2, Day1, 1, "R0002", 2, 200, Day1.AddHours(16), 1, 0, 0, 7, 10)
         Const line As String = "RecordID,TransactionID,ComputerID,OrderDetailID,ProductID,OtherProductName,Amount,PricePerUnit,TotalPrice,SalePrice"
         db.Add("recordorderdetail", line, 1, 100, 1, 1, 1000, "", 4, 90, 360, 360)
         db.Add("recordorderdetail", line, 2, 100, 1, 1, 1000, "", 4, 100, 400, 400)
@@ -135,7 +136,7 @@ Public Class CompareReceiptTests
             Dim receipt As Integer = lines.IndexOf("Receipt |1|||||")
             Assert.Equal({"Receipt |1|||||", "R0001 : 1 December 2026 14:00:00|1|||||",
                           "P1000|Rice|120.00|3|360.00|20.00|340.00", "|Open food|0.00|1|0.00|0.00|0.00",
-                          "|2|Summary|4|360.00|-20.00|340.00", "|3||||ServiceCharge|10.70", "|3||||Grand Total|350.70", "|1|||| |",
+                          "|2|Summary|4|360.00|20.00|340.00", "|3||||ServiceCharge|10.70", "|3||||Grand Total|350.70", "|1|||| |",
                           "Promotion Info : Buy 3|5|||||20.00", "Payment : Cash : 200.00,Card : 150.00|1|||||",
                           "Received By : Chai  Dee|1|||||", "|4|||||"}, lines.Skip(receipt))
             Assert.Equal({"Print Bill # 1|1|||||", "N/A-100/1 : 1 December 2026 12:00:00|1|||||"}, lines.Take(2))
@@ -153,8 +154,12 @@ Public Class CompareReceiptTests
             Assert.Equal("100/1 : 1 December 2026 12:00:00|1|||||", lines(1))
             Assert.Equal({"|3||||Grand Total|360.00", "|3||||Grand Total|400.00", "|3||||Grand Total|357.70"}, lines.Where(Function(l) l.Contains("Grand Total")))
             Dim total As Integer = lines.IndexOf("|3||||Grand Total|357.70")
-            Assert.Equal({"|3||||ServiceCharge|10.00", "|3||||VAT|7.70"}, lines.Skip(total - 2).Take(2))
+            Assert.Equal({"|2|Summary|4|360.00|20.00|340.00", "|3||||ServiceCharge|10.00", "|3||||VAT|7.70"}, lines.Skip(total - 3).Take(3))
             Assert.Equal(2, lines.Where(Function(l) l = "Code|ProductName|UnitPrice|Qty|SubTotal|Discount|Total").Count())
+
+            dt = New DataTable
+            lines = Rows(New ClsCompareReceipt().ListRecordOrderDetail(db.Util, db.Cnn, 101, 1, 3, dt))
+            Assert.Equal({"|3||||Grand Total|0.00", "|3||||VAT|7.00", "|3||||Grand Total|7.00"}, lines.Where(Function(l) l.StartsWith("|3|")))
         End Using
     End Sub
 
