@@ -141,10 +141,10 @@ Public Class ClsCompareReceipt
         DtData.Columns.Add("Diff", System.Type.GetType("System.String"))
         Dim DtTran As New DataTable
 
-        ' Returns one row per transaction and computer that has a bill record in the range. Number
-        ' is the highest print count, so each transaction is compared only against its last
-        ' printed bill.
-        SQLstr = "select transactionid,computerid, max(CurrentNoPrintBillDetail)as Number from recordordertransaction where frontfunctionid=3 And SaleDate >=" & DbUtils.FormatDate(startDate) & " And SaleDate <=" & DbUtils.FormatDate(endDate) & " group by transactionid,computerid"
+        ' Returns one row per transaction and computer that has a bill record of the shop in the
+        ' range. Number is the highest print count, so each transaction is compared only against its
+        ' last printed bill.
+        SQLstr = "select transactionid,computerid, max(CurrentNoPrintBillDetail)as Number from recordordertransaction where frontfunctionid=3 And ShopID=" & ShopID & " And SaleDate >=" & DbUtils.FormatDate(startDate) & " And SaleDate <=" & DbUtils.FormatDate(endDate) & " group by transactionid,computerid"
 
         DtTran = objDB.List(SQLstr, objCnn)
 
@@ -167,7 +167,7 @@ Public Class ClsCompareReceipt
                 ' An empty Select result has GetUpperBound(0) = -1, so this tests for at least one
                 ' match. Only the first match is used.
                 If DtRecord.GetUpperBound(0) >= 0 Then
-                    If Not DtRecord(0)("ReceiptNumber") = "" Then
+                    If Not IsDBNull(DtRecord(0)("ReceiptNumber")) AndAlso Not DtRecord(0)("ReceiptNumber") = "" Then
 
                         ReceiptNumber = "<a href=""JavaScript: newWindow = window.open( '../Reports/Reportcompare_Viewdetail.aspx?TransactionID=" & DtRecord(0)("TransactionID") & "&ComputerID=" & DtRecord(0)("ComputerID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & DtRecord(0)("ReceiptNumber") & "</a>"
 
@@ -206,7 +206,7 @@ Public Class ClsCompareReceipt
                 SQLstr = "TransactionID=" & DtTran.Rows(i)("TransactionID") & " And ComputerID=" & DtTran.Rows(i)("ComputerID") & " And CurrentNoPrintBillDetail=" & DtTran.Rows(i)("Number")
                 RowBill = DtBill.Select(SQLstr)
                 If RowBill.GetUpperBound(0) >= 0 Then
-                    If Not RowBill(0)("ReceiptNumber") = "" Then
+                    If Not IsDBNull(RowBill(0)("ReceiptNumber")) AndAlso Not RowBill(0)("ReceiptNumber") = "" Then
                         BillNumber = "<a href=""JavaScript: newWindow = window.open( '../Reports/Reportcompare_Viewdetail.aspx?TransactionID=" & RowBill(0)("TransactionID") & "&ComputerID=" & RowBill(0)("ComputerID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & RowBill(0)("ReceiptNumber") & "</a>"
                     Else
                         BillNumber = "N/A" & "-" & RowBill(0)("TransactionID") & "/" & RowBill(0)("ComputerID")
@@ -307,15 +307,14 @@ Public Class ClsCompareReceipt
     End Function
 
     ''' <summary>
-    ''' Returns the payment types of the receipt record (FrontFunctionID 4) of one transaction. The
-    ''' join to recordordertransaction repeats each pay line once per record row of the transaction,
-    ''' and grouping by pay type collapses those repeats to one row per type. The result is empty
-    ''' when the transaction has no receipt record or no pay lines.
+    ''' Returns the payment types of the receipt record (FrontFunctionID 4) of one transaction, one
+    ''' row per pay type with the amounts of its pay lines added up. The result is empty when the
+    ''' transaction has no receipt record or no pay lines.
     ''' </summary>
     Public Function ListPaymentType(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal TransactionID As Integer, ByVal ComputerID As Integer) As DataTable
         Dim SQLstr As String = ""
 
-        SQLstr = "SELECT rt.TransactionID,rt.ComputerID,pt.TypeID,pt.PayType,pd.Amount FROM Recordordertransaction rt " & _
+        SQLstr = "SELECT rt.TransactionID,rt.ComputerID,pt.TypeID,pt.PayType,SUM(pd.Amount) AS Amount FROM Recordordertransaction rt " & _
                  "INNER JOIN PayDetail pd ON rt.TransactionID=pd.TransactionID AND rt.ComputerID=pd.ComputerID " & _
                  "INNER JOIN PayType pt ON pd.PayTypeID=pt.TypeID " & _
                  "WHERE rt.TransactionID=" & TransactionID & " AND rt.ComputerID=" & ComputerID & " AND rt.FrontFunctionID=4 " & _
@@ -1355,6 +1354,7 @@ Public Class ClsCompareReceipt
                 strProductLevel &= "," & DtTempProduct.Rows(i)("Productlevelid")
             End If
         Next
+        If strProductLevel = "" Then strProductLevel = "NULL"
 
 
         strSQL = "Select a.StaffRoleID,a.StaffRoleName From Staffrole a,StaffAccess b,ProductLevel c " & _
@@ -1370,11 +1370,12 @@ Public Class ClsCompareReceipt
                 strProductGroup &= "," & DtTempRole.Rows(i)("StaffRoleID")
             End If
         Next
+        If strProductGroup = "" Then strProductGroup = "NULL"
 
         DtStaff = New DataTable
-        ' Returns staff whose role has access to the selected shops. Grouping by StaffID keeps one
-        ' row per staff member.
-        strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strProductGroup & ") And c.ProductlevelID in(" & strProductLevel & ") Group By s.StaffID"
+        ' Returns staff whose role has access to the selected shops, one row per staff member and
+        ' shop.
+        strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strProductGroup & ") And c.ProductlevelID in(" & strProductLevel & ") Group By s.StaffID,c.ProductLevelID"
 
         DtStaff = objDB.List(strSQL, objCnn)
         For i As Integer = 0 To DtStaff.Rows.Count - 1
@@ -1384,6 +1385,7 @@ Public Class ClsCompareReceipt
                 StrStaff &= "," & DtStaff.Rows(i)("staffid")
             End If
         Next
+        If StrStaff = "" Then StrStaff = "NULL"
 
         DtProductGroup = New DataTable
         ' Returns one row per product group a staff member ordered in the range. These rows drive
@@ -1392,7 +1394,7 @@ Public Class ClsCompareReceipt
         If ProductLevelID <> -1 Then
             strSQL = strSQL & " And a.ShopID=" & ProductLevelID
         End If
-        strSQL = strSQL & " Group by g.ProductGroupID, b.orderstaffid Order by b.orderstaffid"
+        strSQL = strSQL & " Group by g.ProductGroupID, b.orderstaffid, a.ShopID Order by b.orderstaffid"
 
         DtProductGroup = objDB.List(strSQL, objCnn)
 
@@ -1408,12 +1410,12 @@ Public Class ClsCompareReceipt
 
         DtSumData = New DataTable
 
-        ' Returns sums per product group and staff. These feed the "Total for" rows.
+        ' Returns sums per product group, staff and shop. These feed the "Total for" rows.
         strSQL = "Select a.ShopID,b.orderstaffid,a.TransactionID,a.ComputerID,a.SaleDate,g.ProductGroupID,g.ProductGroupName,sum(b.Amount) as Amount,sum(c.SalePrice) as SalePrice,sum(c.TotalRetailPrice) as TotalRetailPrice,sum(c.TotalPrice) as TotalPrice From ordertransaction a Inner Join orderdetail b on a.TransactionID=b.TransactionID And a.ComputerID=b.ComputerID Inner Join orderdiscountdetail c on b.TransactionID=c.TransactionID And c.ComputerID=b.ComputerID And c.OrderdetailID=b.OrderdetailID Left Join products p on b.ProductID=p.ProductID Inner Join productdept d on p.ProductDeptID=d.ProductDeptID Inner Join productgroup g on d.ProductGroupID=g.ProductGroupID Where a.TransactionStatusID=2 And a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " And a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " And b.orderstaffid in (" & StrStaff & ")"
         If ProductLevelID <> -1 Then
             strSQL = strSQL & " And  a.ShopID=" & ProductLevelID
         End If
-        strSQL = strSQL & " Group by g.ProductGroupID,b.orderstaffid Order by g.ProductGroupID"
+        strSQL = strSQL & " Group by g.ProductGroupID,b.orderstaffid,a.ShopID Order by g.ProductGroupID"
         DtSumData = objDB.List(strSQL, objCnn)
 
         DtDataTopSheet = New DataTable
@@ -1509,12 +1511,11 @@ Public Class ClsCompareReceipt
                                         dr("ProductName") = RowProduct(vProduct)("ProductName")
                                         dr("Qty") = Format(RowProduct(vProduct)("Amount"), "#,##0")
                                         TotalAmount = RowProduct(vProduct)("Amount")
-                                        strExpression2 = "orderstaffid=" & RowStaff(i)("StaffID")
+                                        strExpression2 = "orderstaffid=" & RowStaff(i)("StaffID") & " And ShopID=" & DtTempProduct.Rows(j)("ProductLevelID")
                                         RowProductOrderDetail = DtDataTopSheet.Select(strExpression2)
                                         ' PercentQty is 100 × product quantity / the staff's
-                                        ' quantity from the top sheet; for example, 12 of 48 gives
-                                        ' 25.00. The top-sheet row is found by staff alone and the
-                                        ' first match is used.
+                                        ' quantity in the shop from the top sheet; for example, 12
+                                        ' of 48 gives 25.00.
                                         dr("PercentQty") = Format(100 * TotalAmount / RowProductOrderDetail(0)("Amount"), "#,##0.00")
                                         dr("SubTotal") = Format(RowProduct(vProduct)("TotalPrice"), "#,##0.00")
                                         TotalPriceProduct = RowProduct(vProduct)("TotalPrice")
@@ -1523,9 +1524,9 @@ Public Class ClsCompareReceipt
                                         dr("TotalSale") = Format(RowProduct(vProduct)("SalePrice"), "#,##0.00")
                                         TotalTotalAmount = RowProduct(vProduct)("SalePrice")
                                         ' PercentTotalSale divides the product's SalePrice by the
-                                        ' staff's TotalPrice from the top sheet. For example,
+                                        ' staff's SalePrice from the top sheet. For example,
                                         ' 90.00 over 400.00 gives 22.50.
-                                        dr("PercentTotalSale") = Format(100 * TotalTotalAmount / RowProductOrderDetail(0)("TotalPrice"), "#,##0.00")
+                                        dr("PercentTotalSale") = Format(100 * TotalTotalAmount / RowProductOrderDetail(0)("SalePrice"), "#,##0.00")
                                         dtData.Rows.Add(dr)
 
                                     Next
@@ -1547,7 +1548,7 @@ Public Class ClsCompareReceipt
                                         Amount = 0
                                     End If
 
-                                    strExpression2 = "orderstaffid=" & RowStaff(i)("StaffID")
+                                    strExpression2 = "orderstaffid=" & RowStaff(i)("StaffID") & " And ShopID=" & DtTempProduct.Rows(j)("ProductLevelID")
                                     RowProductOrderDetail = DtDataTopSheet.Select(strExpression2)
 
                                     If RowProduct.GetUpperBound(0) >= 0 Then
@@ -1585,7 +1586,7 @@ Public Class ClsCompareReceipt
                                     End If
 
                                     If RowProduct.GetUpperBound(0) >= 0 Then
-                                        dr("PercentTotalSale") = Format(100 * TotalDiscount / RowProductOrderDetail(0)("TotalPrice"), "#,##0.00")
+                                        dr("PercentTotalSale") = Format(100 * TotalDiscount / RowProductOrderDetail(0)("SalePrice"), "#,##0.00")
                                     Else
                                         dr("PercentTotalSale") = "0.00"
                                     End If
@@ -1735,6 +1736,7 @@ Public Class ClsCompareReceipt
             End If
 
         Next
+        If strProductLevel = "" Then strProductLevel = "NULL"
 
         ' Get Staff Role
         strSQL = "Select a.StaffRoleID,a.StaffRoleName From Staffrole a,StaffAccess b,ProductLevel c " & _
@@ -1749,6 +1751,7 @@ Public Class ClsCompareReceipt
                 strStaffRole &= "," & DtTempRole.Rows(i)("StaffRoleID")
             End If
         Next
+        If strStaffRole = "" Then strStaffRole = "NULL"
 
         ' Get StaffID
 
@@ -1756,7 +1759,7 @@ Public Class ClsCompareReceipt
 
         strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s " & _
                  "Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strStaffRole & ") And c.ProductlevelID in(" & strProductLevel & ")" & _
-                 " Group By s.StaffID"
+                 " Group By s.StaffID,c.ProductLevelID"
 
         DtStaff = objDB.List(strSQL, objCnn)
         For i As Integer = 0 To DtStaff.Rows.Count - 1
@@ -1766,6 +1769,7 @@ Public Class ClsCompareReceipt
                 strStaff &= "," & DtStaff.Rows(i)("staffid")
             End If
         Next
+        If strStaff = "" Then strStaff = "NULL"
 
         DtTempPaymentID = New DataTable
         ' Returns receipt year, month and id per transaction. Document types are matched on the
@@ -1927,11 +1931,10 @@ Public Class ClsCompareReceipt
                                 ' KPI is SalePrice / NoCustomer. For example, 1,200.00 for 4
                                 ' customers gives 300.00.
                                 dr("KPI") = Format((RowProduct(c)("SalePrice") / (RowProduct(c)("NoCustomer"))), "#,##0.00")
-                                ' The sub total KPI adds up the per-transaction KPIs rather than
-                                ' dividing the staff's sales by the staff's customers. For
-                                ' example, 300.00 for 1 customer and 400.00 for 2 customers give
-                                ' 300.00 + 200.00 = 500.00.
-                                vTotalSale2 += (RowProduct(c)("SalePrice") / (RowProduct(c)("NoCustomer")))
+                                ' The sub total KPI divides the staff's sales by the staff's
+                                ' customers. For example, 300.00 for 1 customer and 400.00 for 2
+                                ' customers give 700.00 / 3 = 233.33.
+                                vTotalSale2 += RowProduct(c)("SalePrice")
                                 dr("Amount") = Format((RowProduct(c)("SalePrice")), "#,##0.00")
                                 strExpression = "ShopID=" & DtTempProduct.Rows(j)("ProductLevelID")
                                 RowProductOrderDetail = DtSumDataTopSheet.Select(strExpression)
@@ -1953,7 +1956,7 @@ Public Class ClsCompareReceipt
                                 ' The staff figures are added into the shop totals used by the
                                 ' grand total row.
                                 vTotalCustomer += vTotalCustomer2
-                                dr("KPI") = Format((vTotalSale2), "#,##0.00")
+                                dr("KPI") = Format((vTotalSale2 / vTotalCustomer2), "#,##0.00")
                                 vTotalSale += vTotalSale2
                                 dr("Amount") = Format((RowProductSum(0)("SalePrice")), "#,##0.00")
                                 strExpression = "ShopID=" & DtTempProduct.Rows(j)("ProductLevelID")
@@ -1976,7 +1979,7 @@ Public Class ClsCompareReceipt
                             dr("Location") = "-"
                             dr("ReceiptNo") = "Grand Total"
                             dr("Customer") = (vTotalCustomer)
-                            dr("KPI") = Format((vTotalSale), "#,##0.00")
+                            dr("KPI") = Format((vTotalSale / vTotalCustomer), "#,##0.00")
                             dr("Amount") = Format((RowProductOrderDetail(0)("SalePrice")), "#,##0.00")
                             ' The shop total is divided by itself, so any non-zero total reads
                             ' 100.00.
@@ -2286,11 +2289,13 @@ Public Class ClsCompareReceipt
         Dim i As Integer
         Try
 
+            ' PayDetail joins as one row per transaction, so each order line is summed once however
+            ' many pay lines the transaction has.
             strSQL = "SELECT os.TransactionID,os.ComputerID,os.SaleDate,tn.TableName,os.OpenTime,os.ReceiptYear,os.ReceiptMonth,os.ReceiptID," & _
                      "s.StaffFirstName,s.StaffLastName,pt.PayType,SUM(ot.Amount)As Amount,SUM(od.SalePrice)As SalePrice,SUM(od.TotalPrice)As TotalPrice " & _
                      "FROM Ordertransaction os INNER JOIN Orderdetail ot ON os.TransactionID=ot.TransactionID AND os.ComputerID=ot.ComputerID " & _
                      "INNER JOIN Orderdiscountdetail od ON ot.OrderdetailID=od.OrderDetailID And ot.TransactionID=od.TransactionID AND ot.ComputerID=od.ComputerID " & _
-                     "INNER JOIN PayDetail pd ON os.TransactionID=pd.TransactionID AND os.ComputerID=pd.ComputerID " & _
+                     "INNER JOIN (SELECT TransactionID,ComputerID,MIN(PayTypeID) AS PayTypeID FROM PayDetail" & If(PayTypeID > -1, " WHERE PayTypeID=" & PayTypeID, "") & " GROUP BY TransactionID,ComputerID) pd ON os.TransactionID=pd.TransactionID AND os.ComputerID=pd.ComputerID " & _
                      "INNER JOIN Paytype pt ON pd.PayTypeID=pt.TypeID " & _
                      "LEFT JOIN TableNo tn ON os.TableID=tn.TableID " & _
                      "LEFT JOIN Staffs s ON os.OpenStaffID=s.StaffID " & _

@@ -102,6 +102,6 @@ Public Class ClsFunction
         Return Format(iDate.Month, "00") & " / " & Format(iDate.Day, "00") & " / " & CStr(Y)
     End Function
     Public Sub MessageBox(ByVal msg As String, ByVal page As Object)
-        page.RegisterClientScriptBlock("OnLoad", "<SCRIPT>alert('" & msg & "');</SCRIPT>")
+        page.RegisterClientScriptBlock("OnLoad", "<SCRIPT>alert('" & HttpUtility.JavaScriptStringEncode(msg) & "');</SCRIPT>")
     End Sub
 End Class

@@ -36,9 +36,9 @@ Public Class ClsGenerateReport
         Html &= "<tbody>"
         For i = 0 To Dt.Rows.Count - 1
             Html &= "<tr class=""smalltext"" style=""background-color:White;"">"
-            Html &= "<td>" & Dt.Rows(i)("productlevelcode") & ":" & Dt.Rows(i)("productlevelname") & "</td>"
+            Html &= "<td>" & System.Web.HttpUtility.HtmlEncode(Dt.Rows(i)("productlevelcode") & ":" & Dt.Rows(i)("productlevelname")) & "</td>"
             Html &= "<td>" & Format(Dt.Rows(i)("redeemdate"), "dd MMMM yyyy") & "</td>"
-            Html &= "<td>" & Dt.Rows(i)("productname") & "</td>"
+            Html &= "<td>" & System.Web.HttpUtility.HtmlEncode(Dt.Rows(i)("productname")) & "</td>"
             Html &= "<td style=""text-align:right;"">" & Format(Dt.Rows(i)("totalamount"), "#,##0") & "</td>"
             Html &= "</tr>"
             sum_total += Dt.Rows(i)("TotalAmount")

@@ -38,6 +38,7 @@ Public Class ClsInfo
                 ProductID &= "," & DtProductLevel.Rows(i)("Productlevelid")
             End If
         Next
+        If ProductID = "" Then ProductID = "NULL"
         StrSql = "Select a.StaffRoleID,a.StaffRoleName From Staffrole a,StaffAccess b,ProductLevel c Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.Deleted=0 And c.ProductLevelID in (" & ProductID & ")"
         StrSql &= " Group By a.StaffRoleID,a.StaffRoleName"
 
@@ -49,6 +50,7 @@ Public Class ClsInfo
                 StaffRoleID &= "," & DtStaffRole.Rows(i)("StaffRoleID")
             End If
         Next
+        If StaffRoleID = "" Then StaffRoleID = "NULL"
         StrSql = "Select s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & StaffRoleID & ") And c.ProductlevelID in(" & ProductID & ")"
         StrSql &= " Group By s.StaffID"
         Return objDB.List(StrSql, objCnn)
@@ -77,6 +79,8 @@ Public Class ClsInfo
         Dim Str As String = "select pd.ProductDeptID,pd.ProductDeptCode,pd.ProductDeptName from productdept pd, productgroup pg where pg.productgroupid = pd.productgroupid And pd.deleted = 0 And pg.deleted = 0 "
         If ProductGroupID > -1 Then
             Str &= " and pg.ProductGroupID=" & ProductGroupID
+        ElseIf ShopID > -1 Then
+            Str &= " and pg.ProductLevelID=" & ShopID
         End If
         Str &= " order by pd.productdeptname"
         Return objDB.List(Str, objCnn)
@@ -88,6 +92,8 @@ Public Class ClsInfo
             Str &= " and pd.productdeptid=" & ProductDeptID
         ElseIf ProductGroupID > -1 Then
             Str &= " and pg.ProductGroupID=" & ProductGroupID
+        ElseIf ShopID > -1 Then
+            Str &= " and pg.ProductLevelID=" & ShopID
         End If
         Str &= " order by p.ProductName1"
         Return objDB.List(Str, objCnn)

@@ -181,6 +181,7 @@ Public Class ClsSaleReports
         Dim strSQL As String
         strSQL = "DELETE FROM producttargetshop WHERE productlevelid=" & ShopID & " And CONCAT(targetdate)=" & targetYear
         Call objDB.sqlExecute(strSQL, objCnn)
+        Return True
     End Function
 
     Public Shared Function InsertTarget(ByVal objDB As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal ProLevelID As Integer, ByVal TargetMonth As Date, ByVal Target As Decimal) As Boolean
@@ -190,6 +191,7 @@ Public Class ClsSaleReports
         ' in the yearly list but not in the real-time report.
         strSQL = "INSERT INTO producttargetshop(ProductLevelID,TargetDate,Target)VALUES(" & ProLevelID & "," & FormatDate(TargetMonth) & "," & Target & ")"
         Call objDB.sqlExecute(strSQL, objCnn)
+        Return True
     End Function
 
     Private Shared Function GetSummarySaleData(ByVal objDB As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection) As DataSet

@@ -16,7 +16,7 @@ CREATE TABLE products (ProductID int, ProductCode varchar(50), ProductName varch
   ProductDeptID int, Deleted int DEFAULT 0);
 CREATE TABLE tableno (TableID int, TableName varchar(100));
 CREATE TABLE recordordertransaction (RecordID int, TransactionID int, ComputerID int, FrontFunctionID int,
-  ShopID int, SaleDate date, TableID int, ReceiptNumber varchar(50) NOT NULL DEFAULT '',
+  ShopID int, SaleDate date, TableID int, ReceiptNumber varchar(50) DEFAULT '',
   TotalProductAmount decimal(18,2) DEFAULT 0, TotalPayAmount decimal(18,2) DEFAULT 0, RecordDateTime datetime,
   CurrentNoPrintBillDetail int DEFAULT 0, ServiceCharge decimal(18,2) DEFAULT 0,
   ServiceChargeVAT decimal(18,2) DEFAULT 0, TransactionExcludeVAT decimal(18,2) DEFAULT 0, RecordStaffID int);

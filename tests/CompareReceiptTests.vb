@@ -81,6 +81,12 @@ Public Class CompareReceiptTests
             Assert.EndsWith(Link("N/A-100/1"), short100("BillNo"))
             Assert.Equal("2|4|400.00|01/12/2026 13:00:00|-1|-50.00|1", String.Join("|", short100("PrintAmount"), short100("BillQty"), short100("BillAmount"), short100("BillTime"), short100("DiffQty"), short100("DiffAmount"), short100("Diff")))
             Assert.Equal("0", result.Select("BillQty='2'")(0)("Diff"))
+
+            db.Util.sqlExecute("UPDATE recordordertransaction SET ReceiptNumber=NULL WHERE TransactionID=101", db.Cnn)
+            dt = New DataTable
+            Dim unnumbered As DataRow = New ClsCompareReceipt().ReceiptCompareBill(db.Util, db.Cnn, 2, Day1, Day1, 1, dt).Select("BillQty='2'")(0)
+            Assert.EndsWith(Link("N/A-101/1"), unnumbered("ReceiptNo"))
+            Assert.EndsWith(Link("N/A-101/1"), unnumbered("BillNo"))
         End Using
     End Sub
 
@@ -177,7 +183,7 @@ Public Class CompareReceiptTests
             Lay(db)
             Dim dt As New DataTable
             Assert.Equal({"Location : Siam<br>StaffCode : ST10:Anan Boon|1|||||||", "Food|1|||||||",
-                          "P1000|Rice|3|100.00|300.00|100.00|20.00|280.00|93.33", "-|Total for Food|3|100.00|300.00|100.00|20.00|280.00|93.33",
+                          "P1000|Rice|3|100.00|300.00|100.00|20.00|280.00|100.00", "-|Total for Food|3|100.00|300.00|100.00|20.00|280.00|100.00",
                           "-|Grand ToTal|3|100%|300.00|100%|20.00|280.00|100%",
                           "Location : Siam<br>StaffCode : ST11:Chai Dee|1|||||||", "Drink|1|||||||",
                           "P1001|Tea|1|100.00|50.00|100.00|0.00|50.00|100.00", "-|Total for Drink|1|100.00|50.00|100.00|0.00|50.00|100.00",
@@ -198,7 +204,7 @@ Public Class CompareReceiptTests
             Assert.EndsWith(Link("122026/000015") & "|2|140.00|280.00|84.85", lines(1))
             Assert.Equal({"-|Sub Total|2|140.00|280.00|84.85", "StaffCode : ST11:Chai Dee|-||||"}, lines.Skip(2).Take(2))
             Assert.EndsWith("|2|25.00|50.00|15.15", lines(4))
-            Assert.Equal({"-|Sub Total|2|25.00|50.00|15.15", "-|Grand Total|4|165.00|330.00|100.00"}, lines.Skip(5))
+            Assert.Equal({"-|Sub Total|2|25.00|50.00|15.15", "-|Grand Total|4|82.50|330.00|100.00"}, lines.Skip(5))
         End Using
     End Sub
 
@@ -210,6 +216,39 @@ Public Class CompareReceiptTests
             Assert.Equal("||||||||", Rows(New ClsCompareReceipt().GetReportByStaff(db.Util, db.Cnn, 2, -1, Day1.AddDays(1), Day1.AddDays(1), dt)).Single())
             dt = New DataTable
             Assert.Equal("|-||||", Rows(New ClsCompareReceipt().GetReportbyBillAndReceipt(db.Util, db.Cnn, 2, "", Day1.AddDays(1), Day1.AddDays(1), dt)).Single())
+
+            ' A shop that no staff role may tag.
+            db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 4, "S03", "Phuket")
+            dt = New DataTable
+            Assert.Equal("||||||||", Rows(New ClsCompareReceipt().GetReportByStaff(db.Util, db.Cnn, 4, -1, Day1, Day1, dt)).Single())
+            dt = New DataTable
+            Assert.Equal("|-||||", Rows(New ClsCompareReceipt().GetReportbyBillAndReceipt(db.Util, db.Cnn, 4, "", Day1, Day1, dt)).Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StaffReportsOverAllShopsKeepEachShopApart()
+        Using db As New Db
+            Lay(db)
+            db.Add("ordertransaction", "TransactionID,ComputerID,ShopID,SaleDate,TransactionStatusID,ReceiptYear,ReceiptMonth,ReceiptID,DocType,CloseComputerID,NoCustomer",
+                   102, 1, 3, Day1, 2, 2026, 12, 16, 8, 1, 1)
+            db.Add("orderdetail", "OrderDetailID,TransactionID,ComputerID,ProductID,OrderStaffID,Amount,Price", 3, 102, 1, 1000, 10, 1, 100)
+            db.Add("orderdiscountdetail", "OrderDetailID,TransactionID,ComputerID,TotalRetailPrice,TotalPrice,SalePrice", 3, 102, 1, 100, 100, 100)
+            Dim dt As New DataTable
+            Dim lines As List(Of String) = Rows(New ClsCompareReceipt().GetReportByStaff(db.Util, db.Cnn, -1, -1, Day1, Day1, dt))
+            Assert.Equal(15, lines.Count)
+            Assert.Equal({"P1000|Rice|3|100.00|300.00|100.00|20.00|280.00|100.00", "-|Total for Food|3|100.00|300.00|100.00|20.00|280.00|100.00"}, lines.Skip(2).Take(2))
+            Assert.Equal({"Location : Chiang Mai<br>StaffCode : ST10:Anan Boon|1|||||||", "Food|1|||||||",
+                          "P1000|Rice|1|100.00|100.00|100.00|0.00|100.00|100.00", "-|Total for Food|1|100.00|100.00|100.00|0.00|100.00|100.00",
+                          "-|Grand ToTal|1|100%|100.00|100%|0.00|100.00|100%"}, lines.Skip(10))
+
+            dt = New DataTable
+            lines = Rows(New ClsCompareReceipt().GetReportbyBillAndReceipt(db.Util, db.Cnn, -1, "", Day1, Day1, dt))
+            Assert.Equal(11, lines.Count)
+            Assert.Equal("-|Grand Total|4|82.50|330.00|100.00", lines(6))
+            Assert.Equal("StaffCode : ST10:Anan Boon|-||||", lines(7))
+            Assert.EndsWith(Link("122026/000016") & "|1|100.00|100.00|100.00", lines(8))
+            Assert.Equal({"-|Sub Total|1|100.00|100.00|100.00", "-|Grand Total|1|100.00|100.00|100.00"}, lines.Skip(9))
         End Using
     End Sub
 
@@ -239,6 +278,7 @@ Public Class CompareReceiptTests
             Dim row As DataRow = dt.Rows.Cast(Of DataRow).Single()
             Assert.EndsWith(Link("122026/000015"), row("ReceiptNo"))
             Assert.Equal("T1|01 December 2026 11:00:00|Anan  Boon", row("TableName") & "|" & row("OpenTime") & "|" & row("StaffName"))
+            Assert.EndsWith("|4.00|350.00|20.00|330.00|Cash", Rows(dt).Single())
         End Using
     End Sub
 

@@ -64,7 +64,19 @@ Public Class FunctionTests
         Dim page As New Page
         Func.MessageBox("Saved", page)
         Assert.True(page.IsClientScriptBlockRegistered("OnLoad"))
+
+        Dim scripts As New ScriptPage
+        Func.MessageBox("Can't save", scripts)
+        Assert.Equal("<SCRIPT>alert('Can\u0027t save');</SCRIPT>", scripts.Script)
     End Sub
+
+    ''' <summary>Keeps the script that MessageBox registers, where a Page would.</summary>
+    Public Class ScriptPage
+        Public Script As String
+        Public Sub RegisterClientScriptBlock(ByVal key As String, ByVal script As String)
+            Me.Script = script
+        End Sub
+    End Class
 End Class
 
 Public Class DropDownListDateTests

@@ -53,6 +53,9 @@ Public Class InfoTests
             Lay(db)
             Assert.Equal({"ST10:Anan Boon"}, Column(Info.ListOrderStaff(db.Util, db.Cnn, 2), "stafffullname"))
             Assert.Equal({"ST10:Anan Boon", "ST11:Chai Dee"}, Column(Info.ListOrderStaff(db.Util, db.Cnn, -1), "stafffullname").OrderBy(Function(n) n))
+            Assert.Empty(Info.ListOrderStaff(db.Util, db.Cnn, 99).Rows)
+            db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 4, "S03", "Phuket")
+            Assert.Empty(Info.ListOrderStaff(db.Util, db.Cnn, 4).Rows)
             Assert.Equal({"Cook"}, Column(Info.ListStaffRole(db.Util, db.Cnn, 3), "StaffRoleName"))
             Assert.Equal({"Cashier", "Cook"}, Column(Info.ListStaffRole(db.Util, db.Cnn, -1), "StaffRoleName").OrderBy(Function(n) n))
         End Using
@@ -88,7 +91,7 @@ Public Class GenerateReportTests
         Using db As New Db
             db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 2, "S01", "Siam")
             db.Add("productlevel", "ProductLevelID,ProductLevelCode,ProductLevelName", 3, "S02", "Chiang Mai")
-            db.Add("products", "ProductID,ProductCode,ProductName", 1000, "P1000", "Mug")
+            db.Add("products", "ProductID,ProductCode,ProductName", 1000, "P1000", "Mug & Cup <L>")
             db.Add("products", "ProductID,ProductCode,ProductName", 1001, "P1001", "Voucher")
             Const redeem As String = "TransactionID,ComputerID,ShopID,RedeemDate"
             db.Add("redeempointordertransaction", redeem, 1, 1, 2, New Date(2026, 12, 1))
@@ -104,7 +107,7 @@ Public Class GenerateReportTests
 
             Dim html As String = New ClsGenerateReport().ReportRedeemProductSummary(db.Cnn, db.Util,
                 DbUtilsModule.DbUtils.FormatDate(New Date(2026, 12, 1)), DbUtilsModule.DbUtils.FormatDate(New Date(2026, 12, 2)), 2)
-            Assert.Contains("<td>S01:Siam</td><td>01 December 2026</td><td>Mug</td><td style=""text-align:right;"">1,002</td>", html)
+            Assert.Contains("<td>S01:Siam</td><td>01 December 2026</td><td>Mug &amp; Cup &lt;L&gt;</td><td style=""text-align:right;"">1,002</td>", html)
             Assert.DoesNotContain("Voucher", html)
             Assert.DoesNotContain("Chiang Mai", html)
             Assert.Contains("SumTotal :</td><td style=""text-align:right;"">1,002</td>", html)
