@@ -679,9 +679,7 @@ Public Class ClsCompareReceipt
         ' table with columns and no rows.
         DtCheckVat = objDB.List("select DisplayReceiptVATableType from productlevel where productlevelid=" & ShopID, objCnn)
 
-        Dim strVatInfo As String = ""
         Dim LocationDo = ""
-        Dim strLocation As String = ""
         Dim LocationDoSh As String = ""
 
         Dim ProductAmount As Double
@@ -1325,8 +1323,6 @@ Public Class ClsCompareReceipt
         Dim RowProduct() As DataRow
         Dim RowProductHD() As DataRow
         Dim RowProductOrderDetail() As DataRow
-        Dim RowResult() As DataRow
-        Dim RowSum() As DataRow
         Dim SubGrandTotalAmount As Double
         Dim GrandTotalAmount As Double
 

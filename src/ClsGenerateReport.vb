@@ -16,7 +16,6 @@ Public Class ClsGenerateReport
         Return objDB.List(StrSql, objCnn)
     End Function
     Public Function ReportRedeemProductSummary(ByVal objCnn As MySqlConnection, ByVal objDB As CDBUtil, ByVal StartDate As String, ByVal EndDate As String, ByVal ProductLevelID As Integer) As String
-        Dim str As String = ""
         Dim Html As String = ""
         Dim Dt As New DataTable
         Dim sum_total As Decimal = 0

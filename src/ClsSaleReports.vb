@@ -30,7 +30,6 @@ Public Class ClsSaleReports
         Dim vrData() As DataRow
 
         Dim lsData As New List(Of TargetSale_Data)
-        Dim Summarytotal As Double = 0
         Dim SummaryTototalTarget As Double = 0
 
         strCriteria = ""
@@ -202,19 +201,11 @@ Public Class ClsSaleReports
         Dim dtMonth As New DataTable
         Dim dtDay As New DataTable
         Dim dtTarget As New DataTable
-        Dim dtData As New DataTable
         Dim dtAmountDay As New DataTable
         Dim dtCurrentSale As New DataTable
         Dim currentDate As Date = Now.AddYears(0) 'current year
         Dim currentMonth As Date = currentDate.AddMonths(0) 'current month
-        Dim oneMonth As Date = currentDate.AddMonths(-1) 'lastmonth
-        Dim twoMonth As Date = currentDate.AddMonths(-2)
         Dim currentDay As Date = currentDate.AddDays(0) 'today
-        Dim oneDay As Date = currentDate.AddDays(-1)
-        Dim twoDay As Date = currentDate.AddDays(-2)
-        Dim threeDay As Date = currentDate.AddDays(-3)
-        Dim fourDay As Date = currentDate.AddDays(-4)
-        Dim fiveDay As Date = currentDate.AddDays(-5)
         ' The invariant culture keeps the year Gregorian whatever calendar the thread culture
         ' uses. It is applied to the year in the SQL text and in the row filters.
         Dim myCultureInfo As System.Globalization.CultureInfo
@@ -358,14 +349,10 @@ Public Class ClsSaleReports
         Dim myCultureInfo As System.Globalization.CultureInfo
         'Daily
         myCultureInfo = Globalization.CultureInfo.InvariantCulture
-        'Monthly
-        Dim first_date_of_lastmonth As New Date(currentDate.AddMonths(-2).Year, currentDate.AddMonths(-2).Month, 1)
-        Dim last_date_of_currentmonth As Date = currentDate.AddDays(-1)
         Dim strCriteria As String
         Dim vrData() As DataRow
         Dim totalDay As Integer
         Dim i As Integer
-        Dim j As Integer
         Dim lsData As New List(Of SummarySaleReportRealTime_Data)
         Dim dtMonth As New DataTable
         Dim dtDay As New DataTable
@@ -388,57 +375,27 @@ Public Class ClsSaleReports
         dtCurrentSale = New DataTable
         dtCurrentSale = dsData.Tables("dtCurrentSale")
 
-        Dim today As Date = currentDate.AddDays(0) 'today
-        Dim oneDayAgo As Date = currentDate.AddDays(-1)
-        Dim twoDaysAgo As Date = currentDate.AddDays(-2)
-        Dim threeDaysAgo As Date = currentDate.AddDays(-3)
-        Dim fourDaysAgo As Date = currentDate.AddDays(-4)
-        Dim fiveDaysAgo As Date = currentDate.AddDays(-5)
         Dim Summary5dayTotal As Double = 0
-        Dim Summary5dayTotalLastMonth As Double = 0
-        Dim Summary5dayTotalTwoLastMonth As Double = 0
         Dim Summary4dayTotal As Double = 0
-        Dim Summary4dayTotalLastMonth As Double = 0
-        Dim Summary4dayTotalTwoLastMonth As Double = 0
         Dim Summary3dayTotal As Double = 0
-        Dim Summary3dayTotalLastMonth As Double = 0
-        Dim Summary3dayTotalTwoLastMonth As Double = 0
         Dim Summary2dayTotal As Double = 0
-        Dim Summary2dayTotalLastMonth As Double = 0
-        Dim Summary2dayTotalTwoLastMonth As Double = 0
         Dim Summary1dayTotal As Double = 0
-        Dim Summary1dayTotalLastMonth As Double = 0
-        Dim Summary1dayTotalTwoLastMonth As Double = 0
         Dim SummaryCurrentDayTotal As Double = 0
         Dim SummaryCurrentMonth As Double = 0
         Dim SummaryCurrentSaleMonth As Double = 0
-        Dim SummaryLastMonth As Double = 0
-        Dim SummaryfirstMonth As Double = 0
         Dim SummaryEstimatePer1Month As Double = 0
         Dim amountDay As Integer = 0
-        Dim SummaryEstimatePer1MonthDiff As Double = 0
         Dim SummaryEstimatePer1MonthAll As Double = 0
         Dim SummarySale As Double = 0
-        Dim SummarySaleOneMonth As Double = 0
-        Dim SummarySaleTwoMonth As Double = 0
-        Dim SummarySaleLastMonth As Double = 0
-        Dim SummarySaleTwoLastMonth As Double = 0
-        Dim SummarySaleCurrentDay As Double = 0
         Dim SummarySaleDay As Double = 0
         Dim SummaryCurrentSale As Double = 0
-        Dim SummarySaleOneMonthPowerByTwo As Double = 0
-        Dim SummaryDiffTargetSale As Double = 0
         Dim SummaryOneMonth As Double = 0
         Dim SummaryTwoMonth As Double = 0
-        Dim SummaryPercentPerMonth As Double = 0
-        Dim SummaryCalPercent As Double = 0
         Dim SummaryTotalTarget As Double = 0
-        Dim SummaryPercentTarget As Double = 0
         Dim SummaryTotalOneMonth As Double = 0
         Dim SummaryTotalTwoMonth As Double = 0
         Dim SummaryTotalCurrentMonth As Double = 0
         Dim SummaryTotalDayInCurrentMonth As Double = 0
-        Dim CurrentMonthDate As Integer = 0
         Dim totalDayInMonth As Integer = 0
         totalDay = 0
         totalDayInMonth = 0
