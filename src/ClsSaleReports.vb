@@ -386,7 +386,7 @@ Public Class ClsSaleReports
         Dim SummaryEstimatePer1Month As Double = 0
         Dim amountDay As Integer = 0
         Dim SummaryEstimatePer1MonthAll As Double = 0
-        Dim SummarySale As Double = 0
+        Dim SummaryTargetSale As Double = 0
         Dim SummarySaleDay As Double = 0
         Dim SummaryCurrentSale As Double = 0
         Dim SummaryOneMonth As Double = 0
@@ -565,7 +565,7 @@ Public Class ClsSaleReports
                     ' TotalTarget is the sum of all the shop's target rows dated on the first day
                     ' of this month.
                     data.TargetSale = vrData(0)("TotalTarget")
-                    SummarySale += data.TargetSale
+                    SummaryTargetSale += data.TargetSale
                     SummaryTotalTarget += data.TargetSale
                 Else
                     data.TargetSale = 0
@@ -620,13 +620,13 @@ Public Class ClsSaleReports
             SumSale.AveragePerMonth = SummaryEstimatePer1Month
             SumSale.OneMonth = SummaryOneMonth
             SumSale.TwoMonth = SummaryTwoMonth
-            SumSale.TargetSale = SummarySale
-            SumSale.DiffTargetSale = SummaryCurrentMonth - SummarySale
-            ' SummarySale adds up targets only for shops that have a target row. Shops without one
-            ' still add their sales to the month total but nothing to the target. The check keeps
+            SumSale.TargetSale = SummaryTargetSale
+            SumSale.DiffTargetSale = SummaryCurrentMonth - SummaryTargetSale
+            ' SummaryTargetSale adds up targets only for shops that have a target row. Shops without
+            ' one still add their sales to the month total but nothing to the target. The check keeps
             ' the overall percent from dividing by zero.
-            If SummarySale > 0 Then
-                SumSale.PercentPerMonth = (SummaryCurrentMonth / SummarySale) * 100
+            If SummaryTargetSale > 0 Then
+                SumSale.PercentPerMonth = (SummaryCurrentMonth / SummaryTargetSale) * 100
             Else
                 SumSale.PercentPerMonth = 0
             End If
