@@ -24,7 +24,7 @@ Public Class ClsInfo
     Public Function ListOrderStaff(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal ProductlevelID As Integer) As DataTable
         Dim DtProductLevel As New DataTable
         Dim DtStaffRole As New DataTable
-        Dim ProductID As String = ""
+        Dim strProductLevel As String = ""
         Dim StaffRoleID As String = ""
         Dim StrSql As String = "Select * From ProductLevel Where deleted=0 And Isshop=1 and productlevelid >1"
         If ProductlevelID <> -1 Then
@@ -32,14 +32,14 @@ Public Class ClsInfo
         End If
         DtProductLevel = objDB.List(StrSql, objCnn)
         For i = 0 To DtProductLevel.Rows.Count - 1
-            If ProductID = "" Then
-                ProductID = DtProductLevel.Rows(i)("Productlevelid")
+            If strProductLevel = "" Then
+                strProductLevel = DtProductLevel.Rows(i)("Productlevelid")
             Else
-                ProductID &= "," & DtProductLevel.Rows(i)("Productlevelid")
+                strProductLevel &= "," & DtProductLevel.Rows(i)("Productlevelid")
             End If
         Next
-        If ProductID = "" Then ProductID = "NULL"
-        StrSql = "Select a.StaffRoleID,a.StaffRoleName From Staffrole a,StaffAccess b,ProductLevel c Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.Deleted=0 And c.ProductLevelID in (" & ProductID & ")"
+        If strProductLevel = "" Then strProductLevel = "NULL"
+        StrSql = "Select a.StaffRoleID,a.StaffRoleName From Staffrole a,StaffAccess b,ProductLevel c Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.Deleted=0 And c.ProductLevelID in (" & strProductLevel & ")"
         StrSql &= " Group By a.StaffRoleID,a.StaffRoleName"
 
         DtStaffRole = objDB.List(StrSql, objCnn)
@@ -51,7 +51,7 @@ Public Class ClsInfo
             End If
         Next
         If StaffRoleID = "" Then StaffRoleID = "NULL"
-        StrSql = "Select s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & StaffRoleID & ") And c.ProductlevelID in(" & ProductID & ")"
+        StrSql = "Select s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & StaffRoleID & ") And c.ProductlevelID in(" & strProductLevel & ")"
         StrSql &= " Group By s.StaffID"
         Return objDB.List(StrSql, objCnn)
     End Function
