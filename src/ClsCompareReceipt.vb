@@ -74,13 +74,13 @@ Public Class ClsCompareReceipt
     ''' <summary>
     ''' Returns the same rows as GetRecordOrderTransactionByTransactionID for the same keys.
     ''' </summary>
-    Private Function GetReceiveBy(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnna As MySql.Data.MySqlClient.MySqlConnection, ByVal TransactionID As Integer, ByVal ComputerID As Integer) As DataTable
+    Private Function GetReceiveBy(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal TransactionID As Integer, ByVal ComputerID As Integer) As DataTable
         Dim SQLstr As String
 
 
         SQLstr = "Select a.*,s.StaffCode,s.StaffFirstName,s.StaffLastName  From recordordertransaction a, Staffs s " & _
                  "Where a.recordstaffid = s.StaffID And a.transactionid =" & TransactionID & " And a.computerid =" & ComputerID
-        Return objDB.List(SQLstr, objCnna)
+        Return objDB.List(SQLstr, objCnn)
     End Function
 
     ''' <summary>
@@ -359,7 +359,7 @@ Public Class ClsCompareReceipt
         Dim vReceiptNoSh As String
         Dim vBillNumber As String
         Dim vLocationBill As String
-        Dim vReceiptDate As String
+        Dim vBillNoDisplay As String
         Dim strSQL As String
 
         Dim strLocation As String = ""
@@ -554,10 +554,10 @@ Public Class ClsCompareReceipt
                         If vBillNumber <> "" Then
                             vLocationBill = RowBill(rowBillIndex)("ReceiptNumber")
                         Else
-                            vReceiptDate = RowBill(rowBillIndex)("TransactionID") & "/" & RowBill(rowBillIndex)("ComputerID")
+                            vBillNoDisplay = RowBill(rowBillIndex)("TransactionID") & "/" & RowBill(rowBillIndex)("ComputerID")
                             vLocationBill = "<a href=""JavaScript: newWindow = window.open( '../Reports/Reportcompare_Viewdetail.aspx?ShopID=" & ShopID & "&TransactionID=" & RowBill(rowBillIndex)("TransactionID") & "&ComputerID=" & RowBill(rowBillIndex)("ComputerID") & _
                                 "&fromYear=" & Year1 & "&fromMonth=" & Month1 & "&fromDay=" & Day1 & "&ToYear=" & Year2 & "&ToMonth=" & Month2 & "&ToDay=" & Day2 & _
-                                "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & vReceiptDate & "</a>"
+                                "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & vBillNoDisplay & "</a>"
                         End If
                         drResultHeader("PrintAmount") = RowBill(rowBillIndex)("CurrentNoPrintBillDetail")
                         drResultHeader("BillNo") = vLocationBill
@@ -1308,7 +1308,7 @@ Public Class ClsCompareReceipt
         Dim DtDataTopSheet As DataTable
 
         Dim strProductLevel As String = ""
-        Dim strProductGroup As String = ""
+        Dim strStaffRole As String = ""
         Dim StrStaff As String = ""
         Dim strSQL As String
         Dim strExpression As String
@@ -1334,7 +1334,7 @@ Public Class ClsCompareReceipt
         Dim Discount As Double
         Dim TotalAmount As Double
         Dim TotalPriceProduct As Double
-        Dim TotalDiscount As Double
+        Dim TotalSale As Double
         Dim TotalTotalAmount As Double
 
         If ProductLevelID <> -1 Then
@@ -1360,18 +1360,18 @@ Public Class ClsCompareReceipt
         DtTempRole = objDB.List(strSQL, objCnn)
 
         For i As Integer = 0 To DtTempRole.Rows.Count - 1
-            If strProductGroup = "" Then
-                strProductGroup = DtTempRole.Rows(i)("StaffRoleID")
+            If strStaffRole = "" Then
+                strStaffRole = DtTempRole.Rows(i)("StaffRoleID")
             Else
-                strProductGroup &= "," & DtTempRole.Rows(i)("StaffRoleID")
+                strStaffRole &= "," & DtTempRole.Rows(i)("StaffRoleID")
             End If
         Next
-        If strProductGroup = "" Then strProductGroup = "NULL"
+        If strStaffRole = "" Then strStaffRole = "NULL"
 
         DtStaff = New DataTable
         ' Returns staff whose role has access to the selected shops, one row per staff member and
         ' shop.
-        strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strProductGroup & ") And c.ProductlevelID in(" & strProductLevel & ") Group By s.StaffID,c.ProductLevelID"
+        strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strStaffRole & ") And c.ProductlevelID in(" & strProductLevel & ") Group By s.StaffID,c.ProductLevelID"
 
         DtStaff = objDB.List(strSQL, objCnn)
         For i As Integer = 0 To DtStaff.Rows.Count - 1
@@ -1486,7 +1486,7 @@ Public Class ClsCompareReceipt
 
                                 TotalAmount = 0
                                 TotalPriceProduct = 0
-                                TotalDiscount = 0
+                                TotalSale = 0
                                 TotalTotalAmount = 0
                                 Amount = 0
                                 Discount = 0
@@ -1497,7 +1497,7 @@ Public Class ClsCompareReceipt
                                     For vProduct As Integer = 0 To RowProduct.Length - 1
                                         TotalAmount = 0
                                         TotalPriceProduct = 0
-                                        TotalDiscount = 0
+                                        TotalSale = 0
                                         TotalTotalAmount = 0
                                         Amount = 0
                                         Discount = 0
@@ -1575,14 +1575,14 @@ Public Class ClsCompareReceipt
 
                                     If RowProduct.GetUpperBound(0) >= 0 Then
                                         dr("TotalSale") = Format(RowProduct(0)("SalePrice"), "#,##0.00")
-                                        TotalDiscount = RowProduct(0)("SalePrice")
+                                        TotalSale = RowProduct(0)("SalePrice")
                                     Else
                                         dr("TotalSale") = "0.00"
-                                        TotalDiscount = 0
+                                        TotalSale = 0
                                     End If
 
                                     If RowProduct.GetUpperBound(0) >= 0 Then
-                                        dr("PercentTotalSale") = Format(100 * TotalDiscount / RowProductOrderDetail(0)("SalePrice"), "#,##0.00")
+                                        dr("PercentTotalSale") = Format(100 * TotalSale / RowProductOrderDetail(0)("SalePrice"), "#,##0.00")
                                     Else
                                         dr("PercentTotalSale") = "0.00"
                                     End If
@@ -1673,7 +1673,7 @@ Public Class ClsCompareReceipt
         Dim DtTempProduct As New DataTable
         Dim DtTempRole As New DataTable
         Dim DtStaff As DataTable
-        Dim DtTempPaymentID As DataTable
+        Dim DtTempReceiptID As DataTable
         Dim DtTempData As DataTable
         Dim DtSumData As DataTable
         Dim DtSumDataTopSheet As DataTable
@@ -1704,7 +1704,7 @@ Public Class ClsCompareReceipt
         Dim vReceiptNoDisplay As String
         Dim vLocationName As String
         Dim vLocationNameSh As String
-        Dim strProductID As String
+        Dim strReceiptLink As String
 
         Dim receiptid As String
         Dim receiptyear As String
@@ -1767,11 +1767,11 @@ Public Class ClsCompareReceipt
         Next
         If strStaff = "" Then strStaff = "NULL"
 
-        DtTempPaymentID = New DataTable
+        DtTempReceiptID = New DataTable
         ' Returns receipt year, month and id per transaction. Document types are matched on the
         ' closing computer and limited to langid 2 and shopid 0.
         strSQL = "select b.documenttypeheader,a.receiptyear,a.receiptmonth,a.receiptid, a.transactionid,a.computerid from OrderTransaction a, Documenttype b where a.DocType = b.DocumentTypeID And a.CloseComputerID = b.ComputerID and b.langid=2 and b.shopid=0 and a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " and a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " and a.receiptid<>0"
-        DtTempPaymentID = objDB.List(strSQL, objCnn)
+        DtTempReceiptID = objDB.List(strSQL, objCnn)
         DtTempData = New DataTable
         ' Returns one row per shop, transaction and ordering staff member. An order taken by two
         ' staff members gives two rows, each carrying the full NoCustomer.
@@ -1838,7 +1838,7 @@ Public Class ClsCompareReceipt
         vTotalCustomer = 0
         vLocationName = ""
         vLocationNameSh = ""
-        strProductID = ""
+        strReceiptLink = ""
         vReceiptNoDisplay = ""
 
         If DtTempProduct.Rows.Count > 0 Then
@@ -1892,7 +1892,7 @@ Public Class ClsCompareReceipt
                                 End If
 
                                 strSQL1 = "transactionid=" & RowProduct(c)("transactionid") & " And computerid=" & RowProduct(c)("computerid")
-                                RowTransactionID = DtTempPaymentID.Select(strSQL1)
+                                RowTransactionID = DtTempReceiptID.Select(strSQL1)
 
                                 If RowTransactionID.GetUpperBound(0) >= 0 Then
                                     receiptid = Convert.ToString(RowTransactionID(0)("ReceiptID"))
@@ -1920,8 +1920,8 @@ Public Class ClsCompareReceipt
                                 ' give "032024/000125".
                                 vReceiptNoDisplay = receiptmonth & receiptyear & "/" & vReceiptNo
 
-                                strProductID = "<a href=""JavaScript: newWindow = window.open( '../Reports/SaleReportByStaff_Viewdetail.aspx?" & "TransactionID=" & RowProduct(c)("TransactionID") & "&ComputerID=" & RowProduct(c)("ComputerID") & "&StaffID=" & RowProduct(c)("OrderStaffID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & vReceiptNoDisplay & "</a>"
-                                dr("ReceiptNo") = strProductID
+                                strReceiptLink = "<a href=""JavaScript: newWindow = window.open( '../Reports/SaleReportByStaff_Viewdetail.aspx?" & "TransactionID=" & RowProduct(c)("TransactionID") & "&ComputerID=" & RowProduct(c)("ComputerID") & "&StaffID=" & RowProduct(c)("OrderStaffID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & vReceiptNoDisplay & "</a>"
+                                dr("ReceiptNo") = strReceiptLink
                                 dr("Customer") = (RowProduct(c)("NoCustomer"))
                                 vTotalCustomer2 += (RowProduct(c)("NoCustomer"))
                                 ' KPI is SalePrice / NoCustomer. For example, 1,200.00 for 4
@@ -2029,10 +2029,10 @@ Public Class ClsCompareReceipt
         Dim DtData As New DataTable
         Dim SQLstr As String
         Dim ReceiptNumber As String
-        Dim strReceiptNo As String
+        Dim strMonth As String
         Dim strID As String
         Dim strYear As String
-        Dim vProductCode As String
+        Dim vReceiptNoDisplay As String
         Dim strReceiptNoSh As String
         Dim strReceiptNoSh1 As String
         Dim TotalAmount, TotalPriceProduct, TotalDiscount, TotalSale As Double
@@ -2049,8 +2049,8 @@ Public Class ClsCompareReceipt
 
         DtData = objDB.List(SQLstr, objCnn)
         ReceiptNumber = ""
-        strReceiptNo = ""
-        vProductCode = ""
+        strMonth = ""
+        vReceiptNoDisplay = ""
         strID = ""
         TotalAmount = 0
         TotalSale = 0
@@ -2065,16 +2065,16 @@ Public Class ClsCompareReceipt
                 strID = Convert.ToString(DtData.Rows(i)("ReceiptID"))
                 ReceiptNumber = strID.PadLeft(6, "0")
                 strID = Convert.ToString(DtData.Rows(i)("ReceiptMonth"))
-                strReceiptNo = strID.PadLeft(2, "0")
+                strMonth = strID.PadLeft(2, "0")
                 strYear = DtData.Rows(i)("ReceiptYear")
-                vProductCode = strReceiptNo & strYear & "/" & ReceiptNumber
-                strReceiptNoSh1 = vProductCode
+                vReceiptNoDisplay = strMonth & strYear & "/" & ReceiptNumber
+                strReceiptNoSh1 = vReceiptNoDisplay
                 ' A "Receipt No" header is written only when the label changes. Within one
                 ' transaction it appears once.
                 If Not (strReceiptNoSh = strReceiptNoSh1) Then
 
                     dr = dtResult.NewRow
-                    dr("ProductCode") = "Receipt No : " & vProductCode
+                    dr("ProductCode") = "Receipt No : " & vReceiptNoDisplay
                     dr("ProductName") = "1"
                     dr("UnitPrice") = ""
                     dr("Qty") = ""
@@ -2159,10 +2159,10 @@ Public Class ClsCompareReceipt
         Dim DtData As New DataTable
         Dim SQLstr As String
         Dim ReceiptNumber As String
-        Dim strReceiptNo As String
+        Dim strMonth As String
         Dim strID As String
         Dim strYear As String
-        Dim vProductCode As String
+        Dim vReceiptNoDisplay As String
         Dim strReceiptNoSh As String
         Dim strReceiptNoSh1 As String
         Dim TotalAmount, TotalPriceProduct, TotalDiscount, TotalSale As Double
@@ -2178,8 +2178,8 @@ Public Class ClsCompareReceipt
             "and a.transactionid=" & TransactionID & " and a.computerid=" & ComputerID
         DtData = objDB.List(SQLstr, objCnn)
         ReceiptNumber = ""
-        strReceiptNo = ""
-        vProductCode = ""
+        strMonth = ""
+        vReceiptNoDisplay = ""
         strID = ""
         TotalAmount = 0
         TotalSale = 0
@@ -2194,14 +2194,14 @@ Public Class ClsCompareReceipt
                 strID = Convert.ToString(DtData.Rows(i)("ReceiptID"))
                 ReceiptNumber = strID.PadLeft(6, "0")
                 strID = Convert.ToString(DtData.Rows(i)("ReceiptMonth"))
-                strReceiptNo = strID.PadLeft(2, "0")
+                strMonth = strID.PadLeft(2, "0")
                 strYear = DtData.Rows(i)("ReceiptYear")
-                vProductCode = strReceiptNo & strYear & "/" & ReceiptNumber
-                strReceiptNoSh1 = vProductCode
+                vReceiptNoDisplay = strMonth & strYear & "/" & ReceiptNumber
+                strReceiptNoSh1 = vReceiptNoDisplay
                 If Not (strReceiptNoSh = strReceiptNoSh1) Then
 
                     dr = dtResult.NewRow
-                    dr("ProductCode") = "Receipt No : " & vProductCode
+                    dr("ProductCode") = "Receipt No : " & vReceiptNoDisplay
                     dr("ProductName") = "1"
                     dr("UnitPrice") = ""
                     dr("Qty") = ""
@@ -2276,12 +2276,12 @@ Public Class ClsCompareReceipt
 
         Dim dr As DataRow
         Dim DtTemp As New DataTable
-        Dim strReceiptNo As String = ""
+        Dim strMonth As String = ""
         Dim strID As String = ""
         Dim strYear As String = ""
         Dim strSQL As String
+        Dim strReceiptLink As String = ""
         Dim vReceiptNoDisplay As String = ""
-        Dim strLocation As String = ""
         Dim i As Integer
         Try
 
@@ -2325,7 +2325,7 @@ Public Class ClsCompareReceipt
 
                 For i = 0 To DtTemp.Rows.Count - 1
                     dr = dtResult.NewRow
-                    strReceiptNo = ""
+                    strMonth = ""
                     strID = ""
                     tempStr = ""
                     ' A receipt id that cannot convert to String raises an exception here, which
@@ -2336,12 +2336,12 @@ Public Class ClsCompareReceipt
 
                     tempStr = DtTemp.Rows(i)("receiptmonth")
 
-                    strReceiptNo = tempStr.PadLeft(2, "0")
+                    strMonth = tempStr.PadLeft(2, "0")
                     strYear = DtTemp.Rows(i)("receiptyear")
 
-                    strLocation = strReceiptNo & strYear & "/" & strID
-                    vReceiptNoDisplay = "<a href=""JavaScript: newWindow = window.open( '../Reports/SaleReportByStaff_Viewdetail.aspx?Action=1&" & "TransactionID=" & DtTemp.Rows(i)("TransactionID") & "&ComputerID=" & DtTemp.Rows(i)("ComputerID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & strLocation & "</a>"
-                    dr("ReceiptNo") = vReceiptNoDisplay
+                    vReceiptNoDisplay = strMonth & strYear & "/" & strID
+                    strReceiptLink = "<a href=""JavaScript: newWindow = window.open( '../Reports/SaleReportByStaff_Viewdetail.aspx?Action=1&" & "TransactionID=" & DtTemp.Rows(i)("TransactionID") & "&ComputerID=" & DtTemp.Rows(i)("ComputerID") & "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & vReceiptNoDisplay & "</a>"
+                    dr("ReceiptNo") = strReceiptLink
                     dr("TableName") = DtTemp.Rows(i)("tablename")
                     dr("OpenTime") = Format(DtTemp.Rows(i)("opentime"), "dd MMMM yyyy HH:mm:ss")
                     dr("StaffName") = DtTemp.Rows(i)("stafffirstname") & "  " & DtTemp.Rows(i)("stafflastname")
