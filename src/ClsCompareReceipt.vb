@@ -1368,7 +1368,6 @@ Public Class ClsCompareReceipt
         Next
         If strStaffRole = "" Then strStaffRole = "NULL"
 
-        DtStaff = New DataTable
         ' Returns staff whose role has access to the selected shops, one row per staff member and
         ' shop.
         strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strStaffRole & ") And c.ProductlevelID in(" & strProductLevel & ") Group By s.StaffID,c.ProductLevelID"
@@ -1383,7 +1382,6 @@ Public Class ClsCompareReceipt
         Next
         If StrStaff = "" Then StrStaff = "NULL"
 
-        DtProductGroup = New DataTable
         ' Returns one row per product group a staff member ordered in the range. These rows drive
         ' the group headers below.
         strSQL = "Select a.ShopID,b.orderstaffid,a.TransactionID,a.ComputerID,a.SaleDate,g.ProductGroupID, g.ProductGroupCode, g.ProductGroupName From ordertransaction a Inner Join orderdetail b on a.TransactionID=b.TransactionID And a.ComputerID=b.ComputerID Left Join products p on b.ProductID=p.ProductID Inner Join productdept d on p.ProductDeptID=d.ProductDeptID Inner Join productgroup g on d.ProductGroupID=g.ProductGroupID Where a.TransactionStatusID=2 And a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " And a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " And b.orderstaffid in (" & StrStaff & ")"
@@ -1394,8 +1392,6 @@ Public Class ClsCompareReceipt
 
         DtProductGroup = objDB.List(strSQL, objCnn)
 
-        DtTempData = New DataTable
-
         ' Returns sums per product, group, staff and shop. These become the item rows.
         strSQL = "Select a.shopid,b.orderstaffid,a.TransactionID,a.ComputerID,a.SaleDate,g.ProductGroupID,g.ProductGroupName,p.ProductID,p.ProductCode,p.ProductName,b.OtherFoodName,sum(b.Amount) as Amount,sum(c.SalePrice) as SalePrice,sum(c.TotalRetailPrice) as TotalRetailPrice,sum(c.TotalPrice) as TotalPrice From ordertransaction a Inner Join orderdetail b on a.TransactionID=b.TransactionID And a.ComputerID=b.ComputerID Inner Join orderdiscountdetail c on b.TransactionID=c.TransactionID And c.ComputerID=b.ComputerID And c.OrderdetailID=b.OrderdetailID Left Join products p on b.ProductID=p.ProductID Inner Join productdept d on p.ProductDeptID=d.ProductDeptID Inner Join productgroup g on d.ProductGroupID=g.ProductGroupID Where a.TransactionStatusID=2 And a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " And a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " And b.orderstaffid in (" & StrStaff & ")"
         If ProductLevelID <> -1 Then
@@ -1404,8 +1400,6 @@ Public Class ClsCompareReceipt
         strSQL = strSQL & " Group by g.ProductGroupID,p.ProductID, b.orderstaffid,a.shopid"
         DtTempData = objDB.List(strSQL, objCnn)
 
-        DtSumData = New DataTable
-
         ' Returns sums per product group, staff and shop. These feed the "Total for" rows.
         strSQL = "Select a.ShopID,b.orderstaffid,a.TransactionID,a.ComputerID,a.SaleDate,g.ProductGroupID,g.ProductGroupName,sum(b.Amount) as Amount,sum(c.SalePrice) as SalePrice,sum(c.TotalRetailPrice) as TotalRetailPrice,sum(c.TotalPrice) as TotalPrice From ordertransaction a Inner Join orderdetail b on a.TransactionID=b.TransactionID And a.ComputerID=b.ComputerID Inner Join orderdiscountdetail c on b.TransactionID=c.TransactionID And c.ComputerID=b.ComputerID And c.OrderdetailID=b.OrderdetailID Left Join products p on b.ProductID=p.ProductID Inner Join productdept d on p.ProductDeptID=d.ProductDeptID Inner Join productgroup g on d.ProductGroupID=g.ProductGroupID Where a.TransactionStatusID=2 And a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " And a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " And b.orderstaffid in (" & StrStaff & ")"
         If ProductLevelID <> -1 Then
@@ -1413,8 +1407,6 @@ Public Class ClsCompareReceipt
         End If
         strSQL = strSQL & " Group by g.ProductGroupID,b.orderstaffid,a.ShopID Order by g.ProductGroupID"
         DtSumData = objDB.List(strSQL, objCnn)
-
-        DtDataTopSheet = New DataTable
 
         ' Returns sums per shop and staff. These are the denominators of every percentage and the
         ' source of the grand total row.
@@ -1751,8 +1743,6 @@ Public Class ClsCompareReceipt
 
         ' Get StaffID
 
-        DtStaff = New DataTable
-
         strSQL = "Select c.ProductLevelID,s.StaffID,s.StaffCode,s.StaffFirstName,s.StaffLastName,concat(s.staffcode,':',s.stafffirstname,' ',s.stafflastname)as stafffullname From Staffrole a,StaffAccess b,ProductLevel c, Staffs s " & _
                  "Where a.StaffRoleID = b.StaffRoleID And b.ProductLevelID = c.ProductLevelID And a.StaffRoleID=s.StaffRoleID And a.Deleted=0 And s.Deleted=0 And a.StaffRoleID in(" & strStaffRole & ") And c.ProductlevelID in(" & strProductLevel & ")" & _
                  " Group By s.StaffID,c.ProductLevelID"
@@ -1767,12 +1757,10 @@ Public Class ClsCompareReceipt
         Next
         If strStaff = "" Then strStaff = "NULL"
 
-        DtTempReceiptID = New DataTable
         ' Returns receipt year, month and id per transaction. Document types are matched on the
         ' closing computer and limited to langid 2 and shopid 0.
         strSQL = "select b.documenttypeheader,a.receiptyear,a.receiptmonth,a.receiptid, a.transactionid,a.computerid from OrderTransaction a, Documenttype b where a.DocType = b.DocumentTypeID And a.CloseComputerID = b.ComputerID and b.langid=2 and b.shopid=0 and a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " and a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " and a.receiptid<>0"
         DtTempReceiptID = objDB.List(strSQL, objCnn)
-        DtTempData = New DataTable
         ' Returns one row per shop, transaction and ordering staff member. An order taken by two
         ' staff members gives two rows, each carrying the full NoCustomer.
         strSQL = "select a.shopid,b.orderstaffid,a.transactionid,a.computerid,a.nocustomer,sum(b.amount)as amount,sum(c.saleprice)as saleprice,sum(c.totalretailprice)as totalretailprice,sum(c.totalprice)as totalprice" & _
@@ -1789,7 +1777,6 @@ Public Class ClsCompareReceipt
 
         DtTempData = objDB.List(strSQL, objCnn)
 
-        DtSumData = New DataTable
         strSQL = "select a.shopid,b.orderstaffid,sum(b.amount)as amount,sum(c.saleprice)as saleprice,sum(c.totalretailprice)as totalretailprice,sum(c.totalprice)as totalprice" & _
                  " from ordertransaction a,orderdetail b,orderdiscountdetail c" & _
                  " where a.transactionid = b.transactionid And a.computerid = b.computerid and b.transactionid=c.transactionid and b.computerid=c.computerid and b.orderdetailid=c.orderdetailid and a.receiptid<>0 and a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " and a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " and b.orderstaffid in(" & strStaff & ")"
@@ -1804,7 +1791,6 @@ Public Class ClsCompareReceipt
 
         DtSumData = objDB.List(strSQL, objCnn)
 
-        DtSumDataTopSheet = New DataTable
         strSQL = "select a.shopid,sum(b.amount)as amount,sum(c.saleprice)as saleprice,sum(c.totalretailprice)as totalretailprice,sum(c.totalprice)as totalprice" & _
                  " from ordertransaction a,orderdetail b,orderdiscountdetail c" & _
                  " where a.transactionid = b.transactionid And a.computerid = b.computerid and b.transactionid=c.transactionid and b.computerid=c.computerid and b.orderdetailid=c.orderdetailid and a.receiptid<>0 and a.SaleDate >=" & DbUtils.FormatDate(StartDate) & " and a.SaleDate <=" & DbUtils.FormatDate(EndDate) & " and b.orderstaffid in(" & strStaff & ")"

@@ -196,7 +196,6 @@ Public Class ClsSaleReports
     Private Shared Function GetSummarySaleData(ByVal objDB As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection) As DataSet
         Dim strSQL As String
         Dim dsreturn As New DataSet
-        Dim dsData As New DataSet
         Dim dtShopList As New DataTable
         Dim dtMonth As New DataTable
         Dim dtDay As New DataTable
@@ -218,12 +217,6 @@ Public Class ClsSaleReports
         ' Run on 15 March, it covers 1 January to 14 March, so the current month total does not
         ' include today.
         Dim last_date_of_currentmonth As Date = currentDate.AddDays(-1)
-
-        dsreturn = New DataSet
-        dsData = New DataSet
-        dtShopList = New DataTable
-        dtDay = New DataTable
-        dtMonth = New DataTable
 
         ' Get Shop
         strSQL = "Select productlevelid,productlevelcode,productlevelname from productlevel"
@@ -274,7 +267,6 @@ Public Class ClsSaleReports
         dsreturn.Tables.Add(dtTarget)
 
         'Amount Day from first day to current day
-        dtAmountDay = New DataTable
         ' amount counts summarysalebydate rows for the shop in the current month, with today left
         ' out. It equals the number of sale days only when the table holds one row per shop per
         ' date. It is the divisor of the month-end estimate.
@@ -284,7 +276,6 @@ Public Class ClsSaleReports
         dsreturn.Tables.Add(dtAmountDay)
 
         'Current Sale Month
-        dtCurrentSale = New DataTable
         ' Month-to-date sales also leave today out, so the estimate divides sales and counted days
         ' over the same span.
         strSQL = "select productlevelid,sum(saleprice)as CurrentSaleMonth from summarysalebydate where year(saledate)='" & currentDay.ToString("yyyy", myCultureInfo) & "' and month(saledate)='" & Format(currentMonth, "MM") & "' and saledate not in(" & FormatDate(currentDay) & ") group by productlevelid"
@@ -369,10 +360,8 @@ Public Class ClsSaleReports
         dtShop = dsData.Tables("ShopList")
         dtData = dsData.Tables("tData")
 
-        dtAmountDay = New DataTable
         dtAmountDay = dsData.Tables("dtAmountDay")
 
-        dtCurrentSale = New DataTable
         dtCurrentSale = dsData.Tables("dtCurrentSale")
 
         Dim Summary5dayTotal As Double = 0
