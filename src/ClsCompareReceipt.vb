@@ -362,7 +362,7 @@ Public Class ClsCompareReceipt
         Dim vBillNoDisplay As String
         Dim strSQL As String
 
-        Dim strLocation As String = ""
+        Dim strReceiptLink As String = ""
         ReceiptNumber = ""
         Dim strExpression As String = ""
 
@@ -465,10 +465,10 @@ Public Class ClsCompareReceipt
                             If vReceiptNoSh <> vLocation Then
                                 ' The link passes ShopID and the split start and end dates so the
                                 ' detail page can open with the same range.
-                                strLocation = "<a href=""JavaScript: newWindow = window.open( '../Reports/Reportcompare_Viewdetail.aspx?ShopID=" & ShopID & "&TransactionID=" & RowReceipt(0)("TransactionID") & "&ComputerID=" & RowReceipt(0)("ComputerID") & _
+                                strReceiptLink = "<a href=""JavaScript: newWindow = window.open( '../Reports/Reportcompare_Viewdetail.aspx?ShopID=" & ShopID & "&TransactionID=" & RowReceipt(0)("TransactionID") & "&ComputerID=" & RowReceipt(0)("ComputerID") & _
                                            "&fromYear=" & Year1 & "&fromMonth=" & Month1 & "&fromDay=" & Day1 & "&ToYear=" & Year2 & "&ToMonth=" & Month2 & "&ToDay=" & Day2 & _
                                            "', '', 'width=900,height=700,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"">" & RowReceipt(0)("ReceiptNumber") & "</a>"
-                                drResultHeader("ReceiptNo") = strLocation
+                                drResultHeader("ReceiptNo") = strReceiptLink
                                 drResultHeader("ReceiptTableName") = RowReceipt(0)("TableName")
                                 drResultHeader("ReceiptQty") = Format(RowReceipt(0)("TotalProductAmount"), "#,##0")
                                 drResultHeader("ReceiptAmount") = Format(RowReceipt(0)("TotalPayAmount"), "#,##0.00")
